@@ -22,8 +22,8 @@ Namespace PCBI.Automation
         End Property
 
         Public Function LoadODBJob(ByVal JobPath As String) As Boolean
-            If JobPath = "" OrElse Not Directory.Exists(Path.Combine(JobPath, "steps")) Then Return False
-            If Directory.GetDirectories(Path.Combine(JobPath, "steps")).Length = 0 Then Return False
+            Dim steps = Path.Combine(JobPath, "steps")
+            If JobPath = "" OrElse Not Directory.Exists(steps) OrElse Directory.GetDirectories(steps).Length = 0 Then Return False
             jobDirectory = JobPath
             Return True
         End Function
