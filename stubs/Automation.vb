@@ -22,8 +22,9 @@ Namespace PCBI.Automation
         End Property
 
         Public Function LoadODBJob(ByVal JobPath As String) As Boolean
+            If JobPath = "" Then Return False
             Dim steps = Path.Combine(JobPath, "steps")
-            If JobPath = "" OrElse Not Directory.Exists(steps) OrElse Directory.GetDirectories(steps).Length = 0 Then Return False
+            If Not Directory.Exists(steps) OrElse Directory.GetDirectories(steps).Length = 0 Then Return False
             jobDirectory = JobPath
             Return True
         End Function
