@@ -37,26 +37,29 @@ Public Class Form1
         ' The filter loads into the window passed in, using tempDir as its working folder.
         Dim filterIPC = New IFilterIPC2581(window)
 
-        Dim LoadDialog = New OpenFileDialog
+        Using LoadDialog = New OpenFileDialog
 
-        LoadDialog.Filter = "IPC2581 files (*.cvg)|*.cvg|All files (*.*)|*.*"
-        LoadDialog.Title = "Select an IPC2581 File to convert it in gerber274x"
+            LoadDialog.Filter = "IPC2581 files (*.cvg)|*.cvg|All files (*.*)|*.*"
+            LoadDialog.Title = "Select an IPC2581 File to convert it in gerber274x"
 
-        'open File -Toggle Dialog
-        If LoadDialog.ShowDialog() = DialogResult.OK Then
-            'Call the IPC2581 Filter
-            If Not filterIPC.Load(LoadDialog.FileName, tempDir, True) Then
+            'open File -Toggle Dialog
+            If LoadDialog.ShowDialog() = DialogResult.OK Then
+                'Call the IPC2581 Filter
+                If Not filterIPC.Load(LoadDialog.FileName, tempDir, True) Then
+                    MessageBox.Show("Could not load " + LoadDialog.FileName + " as IPC2581 data.")
+                End If
             End If
-        End If
+        End Using
     End Sub
 
     Public Class ClassConverter
         Public Sub SaveJobAsGerber(ByVal window As IPCBIWindow)
-            Dim browse As New FolderBrowserDialog
-            browse.Description = "Select directroy for layerfiles as gerber274x."
-            If browse.ShowDialog = Windows.Forms.DialogResult.OK Then
-                ConvertODBToGerber(window.GetODBJobDirectory, browse.SelectedPath, window)
-            End If
+            Using browse As New FolderBrowserDialog
+                browse.Description = "Select directroy for layerfiles as gerber274x."
+                If browse.ShowDialog = Windows.Forms.DialogResult.OK Then
+                    ConvertODBToGerber(window.GetODBJobDirectory, browse.SelectedPath, window)
+                End If
+            End Using
         End Sub
 
         Public Shared Sub ConvertODBToGerber(ByVal JobPath As [String], ByVal GerberDirectory As [String], ByVal window As IPCBIWindow)
