@@ -62,7 +62,7 @@ Public Class Form1
             End Using
         End Sub
 
-        Public Shared Sub ConvertODBToGerber(ByVal JobPath As [String], ByVal GerberDirectory As [String], ByVal window As IPCBIWindow)
+        Public Shared Sub ConvertODBToGerber(ByVal JobPath As String, ByVal GerberDirectory As String, ByVal window As IPCBIWindow)
             'take ODB++ data
             If window.JobIsLoaded OrElse window.LoadODBJob(JobPath) Then
                 'check if job is correct loaded
@@ -72,7 +72,7 @@ Public Class Form1
                     If Not IO.Directory.Exists(GerberDirectory) Then
                         IO.Directory.CreateDirectory(GerberDirectory)
                     End If
-                    For Each layerName As [String] In currentStep.GetAllLayerNames(False)
+                    For Each layerName As String In currentStep.GetAllLayerNames(False)
                         Dim layer As ILayer = currentStep.GetLayer(layerName)
                         ' Layers that are not IODBLayer are skipped without notice.
                         If TypeOf layer Is IODBLayer Then
